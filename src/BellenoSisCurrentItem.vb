@@ -7,9 +7,8 @@ Public Class BellenoSisCurrentItem
 
     Public ReadOnly Property Closed As Boolean
         Get
-            ' True converts to -1 in this comparison, so only a stored -1 gives True. A stored 1
-            ' or any other nonzero value gives False.
-            Return GetInt("_closed&") = True
+            ' The engine keeps the flag as 1 or 0, so any nonzero value is closed.
+            Return GetInt("_closed&") <> 0
         End Get
     End Property
 
@@ -142,18 +141,10 @@ Public Class BellenoSisCurrentItem
     Public Sub setProperty(ByVal propertyName As String, ByVal value As Object)
         MyBase.setProperty(BellenoSisMapControl.Property_Object_Types.SIS_OT_CURITEM, 0, propertyName, value)
     End Sub
-    ''' <summary>
-    ''' This returns Single, so the Double read from SIS is narrowed to about 7 significant digits.
-    ''' Use the Flt property to get the full value.
-    ''' </summary>
-    Public Function GetFlt(ByVal Name As String) As Single
+    Public Function GetFlt(ByVal Name As String) As Double
         Return MyBase.GetFlt(BellenoSisMapControl.Property_Object_Types.SIS_OT_CURITEM, 0, Name)
     End Function
-    ''' <summary>
-    ''' This takes an Integer, so only whole values can be written this way. The Flt property
-    ''' accepts fractions.
-    ''' </summary>
-    Public Sub SetFlt(ByVal Name As String, ByVal Value As Integer)
+    Public Sub SetFlt(ByVal Name As String, ByVal Value As Double)
         MyBase.SetFlt(BellenoSisMapControl.Property_Object_Types.SIS_OT_CURITEM, 0, Name, Value)
     End Sub
     Public Function GetInt(ByVal Name As String) As Integer

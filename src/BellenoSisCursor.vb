@@ -36,7 +36,7 @@ Public Class BellenoSisCursor
         ' cursors on the same source share one name.
         myName = oOverlay.Name & "_crsr"
         Dim intResult As Integer, numFields As Integer
-        intResult = SIS.OpenOverlayCursor(myName, oOverlay.Index, "", 1)
+        intResult = SIS.OpenOverlayCursor(myName, oOverlay.Index, fields, 1)
         ' The count minus one is the last field index, so 5 fields loop over 0 To 4.
         numFields = SIS.GetNumCursorFields(myName) - 1
         Dim Results As String, ResultsAry() As String
@@ -121,7 +121,7 @@ Public Class BellenoSisCursor
     End Sub
 
     Public Sub openCurrentItem()
-
+        SIS.OpenCursorItem(myName)
     End Sub
 
 End Class

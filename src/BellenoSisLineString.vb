@@ -2,8 +2,7 @@ Public Class BellenoSisLineString
     Public pts() As bellenoSisPoint
     Public ReadOnly Property size() As Integer
         Get
-            ' This is the last index, not the point count, so a 4-point string gives 3.
-            Return pts.Length - 1
+            Return pts.Length
         End Get
     End Property
 

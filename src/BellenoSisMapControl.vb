@@ -161,13 +161,13 @@ Partial Public Class BellenoSisMapControl
     End Sub
 
     ''' <summary>
-    ''' Only the first four comma-separated fields are used, as x1, y1, x2, y2. Fewer than four
-    ''' throws IndexOutOfRangeException, and a field that is not numeric throws FormatException.
+    ''' The extent is x1,y1,z1,x2,y2,z2 and fields 0, 1, 3 and 4 are used. Fewer than five fields
+    ''' throw IndexOutOfRangeException, and a field that is not numeric throws FormatException.
     ''' </summary>
     Public Sub zoomWindow(ByVal sExtents As String)
         'convert extent string to doubles and use the double version of zoomWindow
         Dim es() As String = sExtents.Split(",")
-        zoomWindow(Double.Parse(es(0)), Double.Parse(es(1)), Double.Parse(es(2)), Double.Parse(es(3)))
+        zoomWindow(Double.Parse(es(0)), Double.Parse(es(1)), Double.Parse(es(3)), Double.Parse(es(4)))
 
     End Sub
 

@@ -61,19 +61,19 @@ Public Class BellenoSisOverlay : Inherits BellenoSisBaseClass
 
     Public Property Status() As OverlayStatus
         Set(ByVal Value As OverlayStatus)
-            set_Int(OverlayPropertyStrings.Status, Value)
+            Int(OverlayPropertyStrings.Status) = Value
         End Set
         Get
-            Return get_Int(OverlayPropertyStrings.Status)
+            Return Int(OverlayPropertyStrings.Status)
         End Get
     End Property
 
     Public Property Name() As String
         Set(ByVal Value As String)
-            set_Str(OverlayPropertyStrings.Name, Value)
+            Str(OverlayPropertyStrings.Name) = Value
         End Set
         Get
-            Return get_Str(OverlayPropertyStrings.Name)
+            Return Str(OverlayPropertyStrings.Name)
         End Get
     End Property
 
@@ -159,6 +159,7 @@ Public Class BellenoSisOverlay : Inherits BellenoSisBaseClass
         Return New BellenoSisNamedList(SIS, Name + "_list")
     End Function
     Public Function applyFilterIntoList(ByVal filter As BellenoSisPropertyFilter) As BellenoSisNamedList
+        SIS.ScanOverlay(Name + "_" + filter.name + "_list", ItemIndex, filter.name, "")
         Return New BellenoSisNamedList(SIS, Name + "_" + filter.name + "_list")
     End Function
 

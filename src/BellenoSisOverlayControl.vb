@@ -69,7 +69,7 @@ Public Class BellenoSisOverlayControl
 	Public Sub UpdateOverlaySettings()
 		Dim o As BellenoSisOverlay
 		lstOverlays.Items.Clear()
-		For Each o In KSIS.Overlays()
+		For Each o In KSIS.Overlays
 			' Checked means any status other than SIS_INVISIBLE.
 			lstOverlays.Items.Add(o.Name, (o.Status <> BellenoSisOverlay.OverlayStatus.SIS_INVISIBLE))
 		Next
