@@ -45,7 +45,7 @@ Public Class MapControlTests
             Assert.Equal(New String() {"Name", "Pop", "X", "Y"}, ov.Attributes.Keys.ToArray())
             Assert.Equal(3, ov.createList().size)
 
-            MapFixture.AnswerDialog(f.WriteData("roads.csv", "Ref,X,Y", "M1,5,5"))
+            MapFixture.AnswerDialog(f.RoadsFile())
             f.Map.showOverlayManager()
             Assert.Equal("roads", f.Map.Overlays(1).Name)
         End Using

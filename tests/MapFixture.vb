@@ -37,8 +37,12 @@ Public Class MapFixture
         Return Map.ImportDatabase(WriteData("towns.csv", "Name,Pop,X,Y", "A,100,10,10", "B,250,20,40", "C,50,70,80"))
     End Function
 
+    Public Function RoadsFile() As String
+        Return WriteData("roads.csv", "Ref,X,Y", "M1,5,5")
+    End Function
+
     Public Function Roads() As BellenoSisOverlay
-        Return Map.ImportDatabase(WriteData("roads.csv", "Ref,X,Y", "M1,5,5"))
+        Return Map.ImportDatabase(RoadsFile())
     End Function
 
     Public Shared Function Names(ByVal list As BellenoSisNamedList) As String()

@@ -195,9 +195,10 @@ Public Class AxSis
         Dim ds As New Dataset With {.Name = Path.GetFileNameWithoutExtension(fileName)}
         Try
             Dim lines() As String = File.ReadAllLines(fileName)
-            Dim names() As String = lines(0).Split(","c).Select(Function(f) f.Trim().Trim(""""c)).ToArray()
+            Dim fields As Func(Of String, String()) = Function(text) text.Split(","c).Select(Function(f) f.Trim().Trim(""""c)).ToArray()
+            Dim names() As String = fields(lines(0))
             For Each line As String In lines.Skip(1).Where(Function(l) l.Trim() <> "")
-                Dim values() As String = line.Split(","c).Select(Function(f) f.Trim().Trim(""""c)).ToArray()
+                Dim values() As String = fields(line)
                 Dim it As Item = NewItem(0, New List(Of Double()))
                 For c As Integer = 0 To names.Length - 1
                     Dim d As Double
@@ -275,10 +276,17 @@ Public Class AxSis
         Return text.Split(","c).Select(Function(f) Double.Parse(f, CultureInfo.InvariantCulture)).ToArray()
     End Function
 
+    ''' <summary>
+    ''' The box around the points, x1,y1,z1,x2,y2,z2; all 0 when there are none.
+    ''' </summary>
+    Private Shared Function Bounds(ByVal points As IEnumerable(Of Double())) As Double()
+        Dim pts As List(Of Double()) = points.ToList()
+        If pts.Count = 0 Then Return New Double(5) {}
+        Return Enumerable.Range(0, 6).Select(Function(i) If(i < 3, pts.Min(Function(p) p(i)), pts.Max(Function(p) p(i - 3)))).ToArray()
+    End Function
+
     Private Shared Function Extent(ByVal items As IEnumerable(Of Item)) As String
-        Dim pts As List(Of Double()) = items.SelectMany(Function(it) it.Points()).ToList()
-        If pts.Count = 0 Then Return NumberText(New Double(5) {})
-        Return NumberText(Enumerable.Range(0, 6).Select(Function(i) If(i < 3, pts.Min(Function(p) p(i)), pts.Max(Function(p) p(i - 3)))))
+        Return NumberText(Bounds(items.SelectMany(Function(it) it.Points())))
     End Function
 
     Public Sub SetViewExtent(ByVal x1 As Double, ByVal y1 As Double, ByVal z1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal z2 As Double)
@@ -420,8 +428,9 @@ Public Class AxSis
     End Sub
 
     Public Sub ChangeLocusTestMode(ByVal name As String, ByVal geometryTest As Integer, ByVal testMode As Integer)
-        LocusNamed(name).GeometryTest = geometryTest
-        LocusNamed(name).TestMode = testMode
+        Dim l As Locus = LocusNamed(name)
+        l.GeometryTest = geometryTest
+        l.TestMode = testMode
     End Sub
 
     ''' <summary>
@@ -429,8 +438,8 @@ Public Class AxSis
     ''' points. The geometry test says how that relates to the locus rectangle.
     ''' </summary>
     Private Shared Function InLocus(ByVal it As Item, ByVal l As Locus) As Boolean
-        Dim pts As List(Of Double()) = If(l.TestMode = 0, it.Geoms(0).Take(1), it.Points()).ToList()
-        Dim a() As Double = {pts.Min(Function(p) p(0)), pts.Min(Function(p) p(1)), pts.Max(Function(p) p(0)), pts.Max(Function(p) p(1))}
+        Dim b() As Double = Bounds(If(l.TestMode = 0, it.Geoms(0).Take(1), it.Points()))
+        Dim a() As Double = {b(0), b(1), b(3), b(4)}
         Dim r() As Double = l.Rect
         Dim meets As Boolean = a(0) <= r(2) AndAlso a(2) >= r(0) AndAlso a(1) <= r(3) AndAlso a(3) >= r(1)
         Dim inside As Boolean = r(0) <= a(0) AndAlso a(2) <= r(2) AndAlso r(1) <= a(1) AndAlso a(3) <= r(3)
@@ -573,7 +582,8 @@ Public Class AxSis
     End Function
 
     Public Function GetCursorFieldStr(ByVal name As String, ByVal field As Integer) As String
-        Return FieldText(Cursors(name), Cursors(name).Fields(field), "")
+        Dim c As CursorState = Cursors(name)
+        Return FieldText(c, c.Fields(field), "")
     End Function
 
     Public Function GetCursorFieldValues(ByVal name As String, ByVal separator As String, ByVal nullText As String) As String
