@@ -48,23 +48,23 @@ Public Class BellenoSisCurrentItem
             Dim loc As Integer
             Dim PLArray As Object() = lineString.asObject
             Dim numPtsInGeom As Integer
-            numPtsInGeom = SIS.GetGeomNumPt(0)
+            numPtsInGeom = SIS.GetGeomNumPt(nGeom)
 
             ' Points are inserted at position 0 with zero coordinates. Their values do not matter
             ' because the loop below overwrites positions from 0 up.
             Do Until lineString.size <= numPtsInGeom
-                SIS.InsertGeomPt(0, 0, 0, 0, 0)
+                SIS.InsertGeomPt(nGeom, 0, 0, 0, 0)
                 numPtsInGeom += 1
             Loop
 
-            numPtsInGeom = SIS.GetGeomNumPt(0)
+            numPtsInGeom = SIS.GetGeomNumPt(nGeom)
             Do Until lineString.size >= numPtsInGeom
-                SIS.DeleteGeomPt(0, 0)
+                SIS.DeleteGeomPt(nGeom, 0)
                 numPtsInGeom -= 1
             Loop
 
             For loc = 0 To PLArray.Length - 1
-                Me.GeomPt(0, loc) = New bellenoSisPoint(PLArray(loc)(0), PLArray(loc)(1), PLArray(loc)(2))
+                Me.GeomPt(nGeom, loc) = New bellenoSisPoint(PLArray(loc)(0), PLArray(loc)(1), PLArray(loc)(2))
             Next
 
         End Set

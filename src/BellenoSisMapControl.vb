@@ -221,9 +221,8 @@ Partial Public Class BellenoSisMapControl
                     PanX = drag.startDragX - e.x
                     panY = drag.startDragY - e.y
                     sis.SetViewExtent(x1 + PanX, y1 + panY, 0, x2 + PanX, y2 + panY, 0)
-                    sis.SetInt(Property_Object_Types.SIS_OT_WINDOW, 0, "_bPopupMenu&", 1)
-
                 End If
+                sis.SetInt(Property_Object_Types.SIS_OT_WINDOW, 0, "_bPopupMenu&", 1)
                 drag.button = 0
             End If
         Else
@@ -234,7 +233,7 @@ Partial Public Class BellenoSisMapControl
                 drag.startDragY = e.y
                 drag.button = MouseButtons
                 ' The popup menu is suppressed from drag start so that releasing a right-button
-                ' drag does not open it.
+                ' drag does not open it, and allowed again when either drag ends.
                 sis.SetInt(Property_Object_Types.SIS_OT_WINDOW, 0, "_bPopupMenu&", 0)
                 drag.lastClick = Now
             End If

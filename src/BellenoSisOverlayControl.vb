@@ -69,10 +69,13 @@ Public Class BellenoSisOverlayControl
 	Public Sub UpdateOverlaySettings()
 		Dim o As BellenoSisOverlay
 		lstOverlays.Items.Clear()
+		' Adding a checked item raises ItemCheck, which would make the overlay editable.
+		RemoveHandler lstOverlays.ItemCheck, AddressOf lstOverlays_ItemCheck
 		For Each o In KSIS.Overlays
 			' Checked means any status other than SIS_INVISIBLE.
 			lstOverlays.Items.Add(o.Name, (o.Status <> BellenoSisOverlay.OverlayStatus.SIS_INVISIBLE))
 		Next
+		AddHandler lstOverlays.ItemCheck, AddressOf lstOverlays_ItemCheck
 	End Sub
 
 	''' <summary>
@@ -120,7 +123,8 @@ Public Class BellenoSisOverlayControl
 			If (thisOL Is Nothing = False) Then
 				Dim newName As String
 				newName = InputBox("New Name", "Rename Overlay", "")
-				thisOL.Name = newName
+				' Cancel and an empty box both give "", which keeps the old name.
+				If newName.Length > 0 Then thisOL.Name = newName
 				' Rebuilding the list shows the new name but clears the selection.
 				UpdateOverlaySettings()
 			End If

@@ -200,6 +200,8 @@ Public Class MapControlTests
             Assert.Equal(8.0, cur.GeomPt(0, 2).y)
             cur.GeomPoly = poly
             Assert.Equal(poly.lineStrings(0).toString(), cur(0).toString())
+            Record.Exception(Sub() cur(1) = New BellenoSisLineString(New Double(,) {{1, 1, 0}, {2, 2, 0}}))
+            Assert.Equal(poly.lineStrings(0).toString(), cur(0).toString())
             cur.GeomPt(0, 1) = New bellenoSisPoint(9, 1, 0)
 
             cur.SetFlt("width", 1234567.89)

@@ -24,6 +24,7 @@ Public Class MouseTests
             Dim origin As Drawing.Point = sis.PointToScreen(Drawing.Point.Empty)
             Drag(1, origin + New Drawing.Size(50, 50), origin + New Drawing.Size(150, 100))
             Assert.Equal(String.Format("50,{0},0,150,{1},0", h - 100, h - 50), f.Map.theMapControl.GetViewExtent())
+            Assert.Equal(1, f.Map.theMapControl.GetInt(4, 0, "_bPopupMenu&"))
             f.Map.zoomWindow(0, 0, sis.Width, h)
             Drag(3, origin + New Drawing.Size(100, 60), origin + New Drawing.Size(120, 80))
             Assert.Equal(String.Format("-20,20,0,{0},{1},0", sis.Width - 20, h + 20), f.Map.theMapControl.GetViewExtent())

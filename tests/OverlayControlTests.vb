@@ -11,6 +11,9 @@ Public Class OverlayControlTests
             f.Map.removeOverlay(0)
             Assert.Equal(New Object() {"roads"}, f.Box.Items.Cast(Of Object).ToArray())
             Assert.False(f.Box.GetItemChecked(0))
+            f.Map.Overlays(0).Status = BellenoSisOverlay.OverlayStatus.SIS_VISIBLE
+            f.List.UpdateOverlaySettings()
+            Assert.Equal(BellenoSisOverlay.OverlayStatus.SIS_VISIBLE, f.Map.Overlays(0).Status)
         End Using
     End Sub
 
@@ -50,6 +53,10 @@ Public Class OverlayControlTests
             f.MenuItem("Rename").PerformClick()
             Assert.Equal("places", f.Map.Overlays(0).Name)
             Assert.Equal("places", f.Box.Items(0))
+            f.Box.SelectedIndex = 0
+            MapFixture.AnswerDialog("")
+            f.MenuItem("Rename").PerformClick()
+            Assert.Equal("places", f.Map.Overlays(0).Name)
         End Using
     End Sub
 
