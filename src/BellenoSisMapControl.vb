@@ -152,9 +152,8 @@ Partial Public Class BellenoSisMapControl
 
 
     Public Sub zoomOverlay(ByVal overlay As BellenoSisOverlay)
-        ' The literal 5 is SIS_OT_OVERLAY. It reads which dataset the overlay shows, then zooms to
-        ' that dataset's extent.
-        Dim i As Integer = sis.GetInt(5, overlay.Index, "_nDataset&")
+        ' Reads which dataset the overlay shows, then zooms to that dataset's extent.
+        Dim i As Integer = sis.GetInt(Property_Object_Types.SIS_OT_OVERLAY, overlay.Index, "_nDataset&")
         Dim ext As String = sis.GetDatasetExtent(i)
 
         zoomWindow(ext)
@@ -205,7 +204,7 @@ Partial Public Class BellenoSisMapControl
 
         If drag.bDrag Then
             'dragging
-            If MouseButtons = 0 Then
+            If MouseButtons = MouseButtons.None Then
                 drag.bDrag = False
                 If drag.button = MouseButtons.Left Then
                     'drag zoom
@@ -223,7 +222,7 @@ Partial Public Class BellenoSisMapControl
                     sis.SetViewExtent(x1 + PanX, y1 + panY, 0, x2 + PanX, y2 + panY, 0)
                 End If
                 sis.SetInt(Property_Object_Types.SIS_OT_WINDOW, 0, "_bPopupMenu&", 1)
-                drag.button = 0
+                drag.button = MouseButtons.None
             End If
         Else
             ' Equality is required, so holding both buttons together starts no drag.

@@ -1,7 +1,7 @@
 Public Class BellenoSisOverlay : Inherits BellenoSisBaseClass
     ''' <summary>
     ''' Each overlay constructed overwrites the shared "tmpSchema", so the columns are read straight
-    ''' away. The literals 11 and 12 are SIS_OT_SCHEMA and SIS_OT_SCHEMACOLUMN.
+    ''' away.
     ''' </summary>
     Protected Friend Sub New(ByVal theSIS As AxSisLib.AxSis, ByVal Index As Integer)
         MyBase.New(theSIS)
@@ -12,11 +12,11 @@ Public Class BellenoSisOverlay : Inherits BellenoSisBaseClass
         SIS.GetOverlaySchema(Index, "tmpSchema")
         SIS.LoadSchema("tmpSchema")
 
-        Dim columns As Integer = SIS.GetInt(11, 0, "_nColumns&")
+        Dim columns As Integer = SIS.GetInt(BellenoSisMapControl.Property_Object_Types.SIS_OT_SCHEMA, 0, "_nColumns&")
         Dim i As Integer
         For i = 0 To columns - 1
-            Dim formula As String = SIS.GetStr(12, i, "_formula$")
-            Dim name As String = SIS.GetStr(12, i, "_description$")
+            Dim formula As String = SIS.GetStr(BellenoSisMapControl.Property_Object_Types.SIS_OT_SCHEMACOLUMN, i, "_formula$")
+            Dim name As String = SIS.GetStr(BellenoSisMapControl.Property_Object_Types.SIS_OT_SCHEMACOLUMN, i, "_description$")
             ' The key is the column description and the value its formula. Two columns with the
             ' same description make Add throw ArgumentException.
             Attributes.Add(name, formula)
