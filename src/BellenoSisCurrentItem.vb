@@ -43,8 +43,6 @@ Public Class BellenoSisCurrentItem
             Return pts
         End Get
         Set(ByVal lineString As BellenoSisLineString)
-            Dim pt As Object
-            Dim geomToSet As Long
             Dim loc As Integer
             Dim PLArray As Object() = lineString.asObject
             Dim numPtsInGeom As Integer

@@ -35,8 +35,8 @@ Public Class BellenoSisCursor
         ' The cursor name comes from the source name, so overlay "Roads" gives "Roads_crsr". Two
         ' cursors on the same source share one name.
         myName = oOverlay.Name & "_crsr"
-        Dim intResult As Integer, numFields As Integer
-        intResult = SIS.OpenOverlayCursor(myName, oOverlay.Index, fields, 1)
+        Dim numFields As Integer
+        SIS.OpenOverlayCursor(myName, oOverlay.Index, fields, 1)
         ' The count minus one is the last field index, so 5 fields loop over 0 To 4.
         numFields = SIS.GetNumCursorFields(myName) - 1
         Dim Results As String, ResultsAry() As String
@@ -60,8 +60,8 @@ Public Class BellenoSisCursor
         MyBase.New(theSIS)
 
         myName = oList.name & "_crsr"
-        Dim intResult As Integer, numFields As Integer
-        intResult = SIS.OpenListCursor(myName, oList.name, fields)
+        Dim numFields As Integer
+        SIS.OpenListCursor(myName, oList.name, fields)
         numFields = SIS.GetNumCursorFields(myName) - 1
 
         For lngFields As Integer = 0 To numFields

@@ -213,7 +213,7 @@ Partial Public Class BellenoSisMapControl
                     End If
                 ElseIf drag.button = MouseButtons.Right Then
                     'pan
-                    Dim x, y, x1, x2, y1, y2, PanX, panY As Double
+                    Dim x1, x2, y1, y2, PanX, panY As Double
                     sis.SplitExtent(x1, y1, 0, x2, y2, 0, sis.GetViewExtent())
                     ' The view moves by start minus end. Dragging from (100,50) to (110,40) shifts
                     ' the extent by (-10,+10), so the map follows the cursor.
@@ -311,7 +311,6 @@ Partial Public Class BellenoSisMapControl
         'Import database ascii format file
         'returns the new or updated overlay 
 
-        Dim ov As BellenoSisOverlay = Nothing
         ' The dataset is imported at index Count, which is one past the last overlay, so
         ' Overlays(Index) is the new overlay only if Overlays matched the component beforehand.
         Dim Index As Integer = Overlays.Count

@@ -190,7 +190,7 @@ Public Class BellenoSisOverlay : Inherits BellenoSisBaseClass
         Public Const Icon As String = "_nIcon&"
         Public Const Maximum_scale As String = "_scalemax#"
         Public Const Minimum_scale As String = "_scalemin#"
-        Public Const Name As String = ("_name$")
+        Public Const Name As String = "_name$"
         Public Const Notes As String = "_notes$" '(W/O)
         Public Const Number_of_themes As String = "_nTheme&"
         Public Const Pen As String = "_pen$"

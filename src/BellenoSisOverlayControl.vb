@@ -91,7 +91,6 @@ Public Class BellenoSisOverlayControl
 		Else
 			thisOL.Status = BellenoSisOverlay.OverlayStatus.SIS_EDITABLE
 		End If
-		thisOL = Nothing
 	End Sub
 
 	''' <summary>
@@ -115,12 +114,10 @@ Public Class BellenoSisOverlayControl
 	''' Renames overlay (LST ctrl / debug selected item -> overlay Name)
 	''' </summary>
 	Private Sub RenameToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RenameToolStripMenuItem.Click
-		Dim tmpIdx As Integer
-		tmpIdx = lstOverlays.SelectedIndex
-		If (tmpIdx > -1) Then
+		If lstOverlays.SelectedIndex > -1 Then
 			Dim thisOL As BellenoSisOverlay
 			thisOL = KSIS.FindOverlay(lstOverlays.Text)
-			If (thisOL Is Nothing = False) Then
+			If thisOL IsNot Nothing Then
 				Dim newName As String
 				newName = InputBox("New Name", "Rename Overlay", "")
 				' Cancel and an empty box both give "", which keeps the old name.
@@ -135,8 +132,6 @@ Public Class BellenoSisOverlayControl
 	''' Zoom to Extents of overlay (LST ctrl / debug selected item -> overlay Name)
 	''' </summary>
 	Private Sub ZoomExtentsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ZoomExtentsToolStripMenuItem.Click
-		Dim tmpIdx As Integer
-		tmpIdx = lstOverlays.SelectedIndex
 		KSIS.zoomOverlay(lstOverlays.Text)
 	End Sub
 	''' <summary>
@@ -145,13 +140,13 @@ Public Class BellenoSisOverlayControl
 	''' </summary>
 	Private Sub updateCmbUniqueKeyOptions()
 		Dim thisOL As BellenoSisOverlay = KSIS.FindOverlay(lstOverlays.Text)
-		' This test is False for Nothing, so an unknown name leaves the previous choices in place.
-		If TypeOf thisOL Is Object Then
+		' An unknown name leaves the previous choices in place.
+		If thisOL IsNot Nothing Then
 			cmbUniqueKeyOptions.Items.Clear()
             For Each attKVP As KeyValuePair(Of String, String) In thisOL.Attributes
                 cmbUniqueKeyOptions.Items.Add(attKVP.Key)
             Next
-            If TypeOf _Ini Is Object Then
+            If _Ini IsNot Nothing Then
                 Dim keyName As String = _Ini(lstOverlays.Text, "KEY")
                 ' The saved key is selected only if the overlay still has that attribute.
                 If thisOL.Attributes.ContainsKey(keyName) Then
