@@ -46,8 +46,8 @@ Public Class BellenoSisCursor
         ResultsAry = Results.Split(vbTab)
 
         Dim FieldsAry() As String, lngFields As Integer
-        Dim MiscIndex As String = SIS.GetCursorFieldDescription(myName, -1)
-        FieldsAry = MiscIndex.Split(vbTab)
+        Dim FieldNames As String = SIS.GetCursorFieldDescription(myName, -1)
+        FieldsAry = FieldNames.Split(vbTab)
         For lngFields = 0 To numFields
             FieldList.Add(FieldsAry(lngFields))
             ' Add throws if two fields share a name.
